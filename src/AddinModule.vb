@@ -255,10 +255,10 @@ Public Class AddinModule
     Private Sub BtnCommandBarLabels1_Click(ByVal sender As Object) Handles BtnCommandBarLabels1.Click
         GetSelection("11")
     End Sub
-    Private Sub BtnCommandBarEnv2_Click(ByVal sender As Object)
+    Private Sub BtnCommandBarEnv2_Click(ByVal sender As Object) Handles BtnCommandBarEnv2.Click
         GetContact("20")
     End Sub
-    Private Sub BtnCommandBarLabels2_Click(ByVal sender As Object)
+    Private Sub BtnCommandBarLabels2_Click(ByVal sender As Object) Handles BtnCommandBarLabels2.Click
         GetContact("21")
     End Sub
 
