@@ -1,5 +1,6 @@
 Imports System.Reflection
 Imports AddinExpress.MSO
+Imports Microsoft.Win32
 Imports Tools4Contacts
 Imports Xunit
 Imports Outlook = Microsoft.Office.Interop.Outlook
@@ -64,5 +65,28 @@ Public Class AddinModuleTests
         Dim addin = Connect("16.0")
         AssertClickStartsTool(addin, AddressOf CommandBarButton(Of ADXOlInspectorCommandBar)(addin, "Envelopes").PerformClick, "20")
         AssertClickStartsTool(addin, AddressOf RibbonButton(addin, ADXRibbons.msrOutlookContact, "Labels").PerformClick, "21")
+    End Sub
+
+    <Fact>
+    Public Sub RegistrationListsTheAddinForOutlookToLoad()
+        Const Listed As String = "Software\Microsoft\Office\Outlook\Addins\FirstAddIn.AddinModule"
+        AddinModule.AddinRegister(GetType(AddinModule))
+        Using key As RegistryKey = Registry.CurrentUser.OpenSubKey(Listed)
+            Assert.Equal(3, key.GetValue("LoadBehavior"))
+        End Using
+        AddinModule.AddinUnregister(GetType(AddinModule))
+        Assert.Null(Registry.CurrentUser.OpenSubKey(Listed))
+    End Sub
+
+    <Fact>
+    Public Sub ShutdownClosesTheToolStartedLast()
+        Dim addin = Connect("16.0")
+        addin.OnBeginShutdown() ' with no tool started, shutdown goes on
+        CommandBarButton(Of ADXOlInspectorCommandBar)(addin, "Envelopes").PerformClick()
+        Dim tool As Process = StartedTool(addin)
+        addin.OnBeginShutdown()
+        Dim closed As Boolean = tool.WaitForExit(10000)
+        If Not closed Then tool.Kill()
+        Assert.True(closed)
     End Sub
 End Class
