@@ -300,6 +300,9 @@ Public Class AddinModule
             Runtime.InteropServices.Marshal.ReleaseComObject(selObj)
             If Not appExp Is Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(appExp)
             ToolsObj = System.Diagnostics.Process.Start(CorePath & "Tools4Contacts.exe", Source)
+        Else
+            If Not selObj Is Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(selObj)
+            If Not appExp Is Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(appExp)
         End If
     End Sub
 
